@@ -8,10 +8,10 @@ Public Class InternetShortcut
     ''' </summary>
     Private Declare Unicode Function FlushPrivateProfileString Lib "kernel32.dll" Alias "WritePrivateProfileStringW" (ByVal lpApplicationName As Integer, ByVal lpKeyName As Integer, ByVal lpString As Integer, ByVal lpFileName As String) As Integer
     ''' <summary>
-    ''' ANSI variant. VBByRefStr lets the API write the path into the caller's preallocated
+    ''' Unicode variant. VBByRefStr lets the API write the path into the caller's preallocated
     ''' string buffer.
     ''' </summary>
-    Private Declare Function GetPath Lib "shell32.dll" Alias "SHGetFolderPathA" (ByVal hwndOwner As Integer, ByVal nFolder As Integer, ByVal hToken As Integer, ByVal dwFlags As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpszPath As String) As Integer
+    Private Declare Unicode Function GetPath Lib "shell32.dll" Alias "SHGetFolderPathW" (ByVal hwndOwner As Integer, ByVal nFolder As Integer, ByVal hToken As Integer, ByVal dwFlags As Integer, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpszPath As String) As Integer
     Private strFilename As String
     Private Const CSIDL_DESKTOP = 0
     Private Const CSIDL_STARTMENU = 11
@@ -98,7 +98,7 @@ Public Class InternetShortcut
 
     Private Const MAX_PATH As Integer = 260
     Private Sub WriteString(ByVal Section As String, ByVal Key As String, ByVal Value As String)
-        WritePrivateProfileString(Section, Key, Value, strFilename)
+        If WritePrivateProfileString(Section, Key, Value, strFilename) = 0 Then Throw New ComponentModel.Win32Exception()
         ' Flush so the .url file is on disk before returning.
         Flush()
     End Sub

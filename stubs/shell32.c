@@ -1,10 +1,11 @@
-/* Stands in for Windows' shell32.dll: SHGetFolderPathA only, for a Windows-style
-   profile rooted at $HOME. Built into libshell32.so, which Mono finds as shell32.dll. */
+/* Stands in for Windows' shell32.dll: SHGetFolderPathW only, for a Windows-style
+   profile rooted at $HOME. Built into libshell32.so, which Mono finds as shell32.dll.
+   Mono passes the path buffer as UTF-8. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <sys/stat.h>
 
-int SHGetFolderPathA(int hwndOwner, int nFolder, int hToken, int dwFlags, char *pszPath)
+int SHGetFolderPathW(int hwndOwner, int nFolder, int hToken, int dwFlags, char *pszPath)
 {
     const char *folder;
     char *p;
