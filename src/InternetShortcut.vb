@@ -61,11 +61,11 @@ Public Class InternetShortcut
 
 
         If DestinationShortcut = InternetShortcut.Target(PathTo.Quick_Launch) Then
-            Dim shortDationFile As New InternetShortcut(DestinationShortcut & "\Microsoft\Internet Explorer\Quick Launch\" & StartMenuSubFolder.ToString() & "\" & ShortcutName.ToString() & ".url")
-            shortDationFile.WriteString("InternetShortcut", "URL", Url)
+            Dim shortcutFile As New InternetShortcut(DestinationShortcut & "\Microsoft\Internet Explorer\Quick Launch\" & StartMenuSubFolder.ToString() & "\" & ShortcutName.ToString() & ".url")
+            shortcutFile.WriteString("InternetShortcut", "URL", Url)
         Else
-            Dim shortDationFile As New InternetShortcut(DestinationShortcut & "\" & StartMenuSubFolder.ToString() & "\" & ShortcutName.ToString() & ".url")
-            shortDationFile.WriteString("InternetShortcut", "URL", Url)
+            Dim shortcutFile As New InternetShortcut(DestinationShortcut & "\" & StartMenuSubFolder.ToString() & "\" & ShortcutName.ToString() & ".url")
+            shortcutFile.WriteString("InternetShortcut", "URL", Url)
         End If
 
 
@@ -75,23 +75,23 @@ Public Class InternetShortcut
 
     Public Shared Function Target(ByVal SpecialPath As PathTo) As String
         Dim result As Integer
-        Dim s As String
+        Dim path As String
 
         ' The API fills a caller-supplied buffer, so MAX_PATH (260) characters are reserved
         ' first.
-        s = Space(MAX_PATH)
-        result = GetPath(0, SpecialPath, 0, 0, s)
+        path = Space(MAX_PATH)
+        result = GetPath(0, SpecialPath, 0, 0, path)
 
         ' Any nonzero HRESULT yields an empty string.
         If result <> 0 Then
             Return ""
         Else
             ' Cut at the first null terminator to drop the unused buffer tail.
-            result = InStr(s, vbNullChar)
+            result = InStr(path, vbNullChar)
             If (result > 0) Then
-                Return Left(s, result - 1)
+                Return Left(path, result - 1)
             Else
-                Return s
+                Return path
             End If
         End If
     End Function
