@@ -61,10 +61,10 @@ Public Class InternetShortcut
 
 
         If DestinationShortcut = InternetShortcut.Target(PathTo.Quick_Launch) Then
-            Dim shortcutFile As New InternetShortcut(DestinationShortcut & "\Microsoft\Internet Explorer\Quick Launch\" & StartMenuSubFolder.ToString() & "\" & ShortcutName.ToString() & ".url")
+            Dim shortcutFile As New InternetShortcut(DestinationShortcut & "\Microsoft\Internet Explorer\Quick Launch\" & StartMenuSubFolder & "\" & ShortcutName & ".url")
             shortcutFile.WriteString("InternetShortcut", "URL", Url)
         Else
-            Dim shortcutFile As New InternetShortcut(DestinationShortcut & "\" & StartMenuSubFolder.ToString() & "\" & ShortcutName.ToString() & ".url")
+            Dim shortcutFile As New InternetShortcut(DestinationShortcut & "\" & StartMenuSubFolder & "\" & ShortcutName & ".url")
             shortcutFile.WriteString("InternetShortcut", "URL", Url)
         End If
 
